@@ -166,7 +166,7 @@ Partial Class frmMain
                                         "Sum(IIf([КодСтроки]='11' Or [КодСтроки]='12' Or [КодСтроки]='13' Or [КодСтроки]='14' Or [КодСтроки]='15' Or [КодСтроки]='16',[{0}],0))));"
             ' {0} is the column label with its unit, {1} the total row, {2} the sum of the part
             ' rows and {3} the unit.
-            Dim razdel1_name = " В графе '{0}' строка 10 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 11+12+33+44+15+16 ({2} {3})."
+            Dim razdel1_name = " В графе '{0}' строка 10 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 11+12+13+14+15+16 ({2} {3})."
 
             ' Each pass inserts one dictionary key as the column to sum. Rows are grouped by
             ' region name. A region is flagged only when its parts exceed the total by more than
