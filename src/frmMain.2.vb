@@ -38,18 +38,18 @@ Partial Class frmMain
             Dim ready As String
             Dim comm As New OleDb.OleDbCommand
 
-            ' Runs only when the log file already exists. Every running process named notepad is
-            ' ended, whatever file it has open.
+            ' Runs only when the log file already exists. Only the notepad that this window opened
+            ' on the log is ended; other notepads keep running.
             If System.IO.File.Exists(fileErrors) Then
                 Dim proc() = System.Diagnostics.Process.GetProcessesByName("notepad")
                 For Each p In proc
-                    p.Kill()
+                    If procNotepad IsNot Nothing AndAlso Not procNotepad.HasExited AndAlso p.Id = procNotepad.Id Then p.Kill()
                 Next
             End If
 
-            ' "-".PadLeft(30) gives 29 spaces followed by one dash. This is the only WriterTXT
+            ' "-".PadLeft(30, "-"c) gives a line of 30 dashes. This is the only WriterTXT
             ' call whose last argument is False; every later call passes True.
-            WriterTXT(fileErrors, "-".PadLeft(30), False)
+            WriterTXT(fileErrors, "-".PadLeft(30, "-"c), False)
 
             ' isDirty stays False until the first finding. Each block writes the timestamp only
             ' while it is False, so the timestamp appears once, just above the first finding. A
@@ -85,9 +85,8 @@ Partial Class frmMain
                     While reader.Read
 
                         If Not isDirty Then
-                            ' "hh" is a 12-hour hour with no AM/PM marker, so 14:05:00 is written
-                            ' as 02:05:00.
-                            WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                            ' "HH" is a 24-hour hour, so 14:05:00 is written as 14:05:00.
+                            WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                         End If
 
                         ' lesn holds the last heading written. A blank line and the upper-cased
@@ -134,7 +133,7 @@ Partial Class frmMain
                 reader.Close()
 
                 If numberOKVED = 0 Then
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                     ' The region name is taken from the in-memory ds table, not from the database.
                     ' If no row matches, the list is empty and T_Query(0) throws
                     ' ArgumentOutOfRangeException.
@@ -183,7 +182,7 @@ Partial Class frmMain
                     ' The same timestamp, heading and lesn_sName2 steps as in the blocks above
                     ' repeat in every check, so a finding from any check is formatted the same
                     ' way.
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -219,7 +218,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -256,7 +255,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -293,7 +292,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -330,7 +329,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -364,7 +363,7 @@ Partial Class frmMain
             Dim reader1 As OleDb.OleDbDataReader = comm.ExecuteReader()
             While reader1.Read
 
-                If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                 If lesn <> reader1(0).ToString Then
                     lesn = reader1(0).ToString
@@ -386,14 +385,14 @@ Partial Class frmMain
                                         "Sum(IIf([КодСтроки]='20',[{0}],0)) AS res1, " & _
                                         "Sum(IIf([КодСтроки]='21' Or [КодСтроки]='22' Or [КодСтроки]='23' Or [КодСтроки]='24',[{0}],0))  AS res2 " & _
                         "FROM (Данные_13ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_13ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_13ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_ЛесКультуры_13 ON Данные_13ГЛР.КодЛесКультуры = Сп_ЛесКультуры_13.КодЛесКультуры " & _
-                        "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " & _
+                        "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " & _
                         "HAVING (((Sum(IIf([КодСтроки]='20',[{0}],0))-" & _
                                             "Sum(IIf([КодСтроки]='21' Or [КодСтроки]='22' Or [КодСтроки]='23' Or [КодСтроки]='24',[{0}],0)))<0));"
             Dim razdel22_name = " В графе '{0}' строка 20 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 21+22+23+24 ({2} {3})."
 
-            ' The district checks group by district name alone, so districts that share a name are
-            ' summed together. Any excess is reported, with no tolerance: a total of 10 with parts
-            ' of 10.01 is reported. Values and labels use "га".
+            ' The district checks group by region and district name, so districts that share a name
+            ' across regions are checked apart. Any excess is reported, with no tolerance: a total of
+            ' 10 with parts of 10.01 is reported. Values and labels use "га".
             For Each pair In dictLesNasag
 
                 ready = String.Format(razdel22_sql, pair.Key)
@@ -403,7 +402,7 @@ Partial Class frmMain
                 While reader.Read
 
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -429,7 +428,7 @@ Partial Class frmMain
                                         "Sum(IIf([КодСтроки]='30',[{0}],0)) AS res1, " & _
                                         "Sum(IIf([КодСтроки]='31' Or [КодСтроки]='32' Or [КодСтроки]='33' Or [КодСтроки]='34',[{0}],0))  AS res2 " & _
                         "FROM (Данные_13ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_13ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_13ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_ЛесКультуры_13 ON Данные_13ГЛР.КодЛесКультуры = Сп_ЛесКультуры_13.КодЛесКультуры " & _
-                        "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " & _
+                        "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " & _
                         "HAVING (((Sum(IIf([КодСтроки]='30',[{0}],0))-" & _
                                         "Sum(IIf([КодСтроки]='31' Or [КодСтроки]='32' Or [КодСтроки]='33' Or [КодСтроки]='34',[{0}],0)))<0));"
             Dim razdel33_name = " В графе '{0}' строка 30 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 31+32+33+34 ({2} {3})."
@@ -443,7 +442,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -468,7 +467,7 @@ Partial Class frmMain
                                         "Sum(IIf([КодСтроки]='50',[{0}],0)) AS res1, " & _
                                         "Sum(IIf([КодСтроки]='51' Or [КодСтроки]='52' Or [КодСтроки]='53' ,[{0}],0))  AS res2 " & _
                                 "FROM (Данные_13ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_13ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_13ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_ЛесКультуры_13 ON Данные_13ГЛР.КодЛесКультуры = Сп_ЛесКультуры_13.КодЛесКультуры " & _
-                                "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " & _
+                                "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " & _
                                 "HAVING (((Sum(IIf([КодСтроки]='50',[{0}],0))-" & _
                                         "Sum(IIf([КодСтроки]='51' Or [КодСтроки]='52' Or [КодСтроки]='53',[{0}],0)))<0));"
             Dim razdel44_name = " В графе '{0}' строка 50 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 51+52+53 ({2} {3})."
@@ -481,7 +480,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -500,13 +499,13 @@ Partial Class frmMain
             Next
 
             'для таблицы Данные_13ГЛР
-            'строка 13 >= Сумма(23-32)
+            'строка 13 >= Сумма(23)
 
             Dim razdel55_sql = "SELECT Словарь_Лесничеств.НаименованиеЛесничества, " & _
                                         "Sum(IIf([КодСтроки]='13',[{0}],0)) AS res1, " & _
-                                        "Sum(IIf([КодСтроки]='23' Or [КодСтроки]='32',[{0}],0))  AS res2 " & _
+                                        "Sum(IIf([КодСтроки]='23',[{0}],0))  AS res2 " & _
                                 "FROM (Данные_13ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_13ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_13ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_ЛесКультуры_13 ON Данные_13ГЛР.КодЛесКультуры = Сп_ЛесКультуры_13.КодЛесКультуры " & _
-                                "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " & _
+                                "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " & _
                                 "HAVING (((Sum(IIf([КодСтроки]='13',[{0}],0))-" & _
                                         "Sum(IIf([КодСтроки]='23' ,[{0}],0)))<0));"
             Dim razdel55_name = " В графе '{0}' строка 13 ({1} {3}) должна быть БОЛЬШЕ или РАВНА строкb 23 ({2} {3})."
@@ -521,7 +520,7 @@ Partial Class frmMain
 
                 While reader.Read
 
-                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                    If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                     If lesn <> reader(0).ToString Then
                         lesn = reader(0).ToString
@@ -553,7 +552,7 @@ Partial Class frmMain
             reader1 = comm.ExecuteReader()
             While reader1.Read
 
-                If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
 
                 If lesn <> reader1(0).ToString Then
                     lesn = reader1(0).ToString

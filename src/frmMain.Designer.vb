@@ -74,12 +74,12 @@ Partial Class frmMain
     ' Each check runs for the chosen region and unit; the log it wrote is then opened in Notepad.
     Private Sub btn_Контроль12_Click(sender As Object, e As EventArgs) Handles btn_Контроль12.Click
         n_Контроль_12()
-        Process.Start("notepad", fileErrors)
+        procNotepad = Process.Start("notepad", fileErrors)
     End Sub
 
     Private Sub btn_Контроль13_Click(sender As Object, e As EventArgs) Handles btn_Контроль13.Click
         n_Контроль_13()
-        Process.Start("notepad", fileErrors)
+        procNotepad = Process.Start("notepad", fileErrors)
     End Sub
 
 End Class

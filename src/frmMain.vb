@@ -4,6 +4,7 @@ Partial Public Class frmMain
 
     Private codeSub As String
     Private isDirty As Boolean
+    Private procNotepad As Process
     Public WithEvents cmbox_СубъектРФ As ComboBox
     Public WithEvents cmbox_Лесничество As ComboBox
 
@@ -44,11 +45,11 @@ Partial Public Class frmMain
             ' Placeholders: {0} is the parent row code, {1} its sub-row and {2} the column name. A
             ' unit is reported only when the sub-row exceeds the parent by more than 0.3. For
             ' example, 100 = 5.0 and 101 = 5.4 differ by 0.4 and are reported, while 5.3 differs
-            ' by exactly 0.3 and is not. Grouping is by name only, so units that share a name
-            ' across regions are summed as one.
+            ' by exactly 0.3 and is not. Grouping is by region and name, so units that share a
+            ' name across regions are checked apart.
             sqlForest = "SELECT Словарь_Лесничеств.НаименованиеЛесничества, Sum(IIf([КодСтроки]='{0}',[{2}],0)) AS res1, Sum(IIf([КодСтроки]='{1}',[{2}],0)) AS res2 " & _
                     "FROM (Данные_12ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_12ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_12ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_СпособЛВ_12 ON Данные_12ГЛР.КодСЛ = Сп_СпособЛВ_12.КодСЛ " & _
-                    "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " & _
+                    "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " & _
                     "HAVING (((Sum(IIf([КодСтроки]='{1}',[{2}],0))-Sum(IIf([КодСтроки]='{0}',[{2}],0)))>0.3));"
             ' This is the same pairwise check per region on Данные_12ГЛР_суб, with the same 0.3
             ' allowance even though this table is in thousand hectares. Neither template has a
@@ -80,10 +81,10 @@ Partial Public Class frmMain
             If IO.File.Exists(fileErrors) Then
                 Dim ps() As Process = Process.GetProcessesByName("notepad")
                 For Each p As Process In ps
-                    p.Kill()
+                    If procNotepad IsNot Nothing AndAlso Not procNotepad.HasExited AndAlso p.Id = procNotepad.Id Then p.Kill()
                 Next
             End If
-            WriterTXT(fileErrors, "-".PadLeft(30), False)
+            WriterTXT(fileErrors, "-".PadLeft(30, "-"c), False)
             isDirty = False
             msgText = "Загружено {0} из {1} лесничеств."
             ' The unloaded-units count runs only when "*" (all forestry units) is selected, and
@@ -118,7 +119,7 @@ Partial Public Class frmMain
                         ' no check finds anything, no timestamp is written.
                         If Not isDirty Then
 
-                            WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                            WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                         End If
                         ' forest holds the last heading written and is shared by every check, so
                         ' consecutive violations for the same name fall under one heading. A name
@@ -153,7 +154,7 @@ Partial Public Class frmMain
                         While dataread.Read
                             If Not isDirty Then
 
-                                WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                                WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                             End If
                             If forest <> dataread(0).ToString Then
                                 forest = dataread(0).ToString
@@ -183,7 +184,7 @@ Partial Public Class frmMain
                 While dataread.Read
                     If Not isDirty Then
 
-                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                     End If
                     If forest <> dataread(0).ToString Then
                         forest = dataread(0).ToString
@@ -210,7 +211,7 @@ Partial Public Class frmMain
                 While dataread.Read
                     If Not isDirty Then
 
-                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                     End If
                     If forest <> dataread(0).ToString Then
                         forest = dataread(0).ToString
@@ -240,7 +241,7 @@ Partial Public Class frmMain
                         While dataread.Read
                             If Not isDirty Then
 
-                                WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                                WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                             End If
                             If forest <> dataread(0).ToString Then
                                 forest = dataread(0).ToString
@@ -258,7 +259,7 @@ Partial Public Class frmMain
             ' This is the forestry-unit version of the 110 sum check, again with no allowance.
             sqlForest = "SELECT Словарь_Лесничеств.НаименованиеЛесничества, Sum(IIf([КодСтроки]='110',[{0}],0)) AS res1, Sum(IIf([КодСтроки]='112' Or [КодСтроки]='114' Or [КодСтроки]='116',[{0}],0))  AS res2 " & _
                     "FROM (Данные_12ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_12ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_12ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_СпособЛВ_12 ON Данные_12ГЛР.КодСЛ = Сп_СпособЛВ_12.КодСЛ " & _
-                    "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " & _
+                    "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " & _
                     "HAVING (((Sum(IIf([КодСтроки]='110',[{0}],0))-Sum(IIf([КодСтроки]='112' Or [КодСтроки]='114' Or [КодСтроки]='116',[{0}],0)))<0));"
             msgText1 = " В графе '{0}' строка 110 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 112+114+116 ({2} {3})."
             For Each kvp As KeyValuePair(Of String, String) In DictElements
@@ -269,7 +270,7 @@ Partial Public Class frmMain
                 While dataread.Read
                     If Not isDirty Then
 
-                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                     End If
                     If forest <> dataread(0).ToString Then
                         forest = dataread(0).ToString
@@ -286,7 +287,7 @@ Partial Public Class frmMain
             ' This is the forestry-unit version of the 111 sum check.
             sqlForest = "SELECT Словарь_Лесничеств.НаименованиеЛесничества, Sum(IIf([КодСтроки]='111',[{0}],0)) AS res1, Sum(IIf([КодСтроки]='113' Or [КодСтроки]='115' Or [КодСтроки]='117',[{0}],0))  AS res2 " & _
                     "FROM (Данные_12ГЛР INNER JOIN Словарь_Лесничеств ON (Данные_12ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_12ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ)) INNER JOIN Сп_СпособЛВ_12 ON Данные_12ГЛР.КодСЛ = Сп_СпособЛВ_12.КодСЛ " &
-                    "GROUP BY Словарь_Лесничеств.НаименованиеЛесничества " &
+                    "GROUP BY Словарь_Лесничеств.КодСубъектаРФ, Словарь_Лесничеств.НаименованиеЛесничества " &
                     "HAVING (((Sum(IIf([КодСтроки]='111',[{0}],0))-Sum(IIf([КодСтроки]='113' Or [КодСтроки]='115' Or [КодСтроки]='117',[{0}],0)))<0));"
             msgText1 = " В графе '{0}' строка 111 ({1} {3}) должна быть БОЛЬШЕ или РАВНА сумме строк 113+115+117 ({2} {3})."
             For Each kvp As KeyValuePair(Of String, String) In DictElements
@@ -297,7 +298,7 @@ Partial Public Class frmMain
                 While dataread.Read
                     If Not isDirty Then
 
-                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd hh:mm:ss"), True)
+                        WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                     End If
                     If forest <> dataread(0).ToString Then
                         forest = dataread(0).ToString

@@ -55,10 +55,12 @@ Public Class frmMainTests
         End Using
     End Sub
 
+    ' A unit of the same name in another region is checked apart.
     <Fact>
     Public Sub Control12_reports_a_unit_row_over_its_parent_by_more_than_0_3()
-        Using form = Открыть("INSERT INTO Данные_12ГЛР (КодСубъектаРФ, КодЛесничества, КодСЛ, ЛЗВГари) VALUES " &
-                             "('01', '1', '100', 5.0), ('01', '1', '101', 5.4), ('01', '2', '100', 5.0), ('01', '2', '101', 5.3);")
+        Using form = Открыть("INSERT INTO Словарь_Лесничеств VALUES ('02', '2', 'Майкопское');" &
+                             "INSERT INTO Данные_12ГЛР (КодСубъектаРФ, КодЛесничества, КодСЛ, ЛЗВГари) VALUES " &
+                             "('01', '1', '100', 5.0), ('01', '1', '101', 5.4), ('01', '2', '100', 5.0), ('01', '2', '101', 5.3), ('02', '2', '100', 1.0);")
             Dim log = Контроль(form, form.btn_Контроль12, "01", "1")
             Assert.Contains("МАЙКОПСКОЕ" & Environment.NewLine & " В графе 'гари, га' строка 100 (5 га) должна быть БОЛЬШЕ или РАВНА строки 101 (", log)
             Assert.DoesNotContain("ГИАГИНСКОЕ", log)
@@ -78,7 +80,7 @@ Public Class frmMainTests
     <Fact>
     Public Sub Control12_without_violations_leaves_only_the_dash_line()
         Using form = Открыть("INSERT INTO Данные_12ГЛР (КодСубъектаРФ, КодЛесничества, КодСЛ, ЛЗВГари) VALUES ('01', '1', '100', 5.0), ('01', '1', '101', 5.0);")
-            Assert.Equal("-".PadLeft(30) & Environment.NewLine, Контроль(form, form.btn_Контроль12, "01", "1"))
+            Assert.Equal(New String("-"c, 30) & Environment.NewLine, Контроль(form, form.btn_Контроль12, "01", "1"))
         End Using
     End Sub
 
@@ -90,17 +92,23 @@ Public Class frmMainTests
         End Using
     End Sub
 
+    ' Units of the same name in two regions are checked apart, and row 13 is checked against
+    ' row 23 alone.
     <Fact>
     Public Sub Control13_sums_regions_with_a_0_3_allowance_and_units_without()
-        Using form = Открыть("INSERT INTO Данные_13ГЛР_суб (КодСубъектаРФ, КодЛесКультуры, Списано) VALUES " &
+        Using form = Открыть("INSERT INTO Словарь_Лесничеств VALUES ('02', '2', 'Майкопское');" &
+                             "INSERT INTO Сп_ЛесКультуры_13 VALUES ('13', '13'), ('23', '23'), ('32', '32');" &
+                             "INSERT INTO Данные_13ГЛР_суб (КодСубъектаРФ, КодЛесКультуры, Списано) VALUES " &
                              "('01', '20', 5.0), ('01', '21', 5.3), ('02', '20', 5.0), ('02', '21', 5.2), ('02', '22', 0.2);" &
                              "INSERT INTO Данные_13ГЛР (КодСубъектаРФ, КодЛесничества, КодЛесКультуры, Списано) VALUES " &
-                             "('01', '1', '20', 10.0), ('01', '1', '21', 10.1), ('01', '2', '20', 10.0), ('01', '2', '21', 10.0);")
+                             "('01', '1', '20', 10.0), ('01', '1', '21', 10.1), ('01', '2', '20', 10.0), ('01', '2', '21', 10.0), ('02', '2', '20', 1.0), " &
+                             "('01', '3', '13', 1.0), ('01', '3', '23', 2.0), ('01', '3', '32', 5.0);")
             Dim log = Контроль(form, form.btn_Контроль13, "01", "1")
             Assert.DoesNotContain("АДЫГЕЯ", log)
             Assert.Contains("БАШКОРТОСТАН" & Environment.NewLine & " В графе 'списано, тыс.га' строка 20 (5 тыс.га) должна быть БОЛЬШЕ или РАВНА сумме строк 21+22+23+24 (", log)
             Assert.Contains("МАЙКОПСКОЕ" & Environment.NewLine & " В графе 'списано, га' строка 20 (10 га) должна быть БОЛЬШЕ или РАВНА сумме строк 21+22+23+24 (", log)
             Assert.DoesNotContain("ГИАГИНСКОЕ", log)
+            Assert.Contains(" В графе 'списано, га' строка 13 (1 га) должна быть БОЛЬШЕ или РАВНА строкb 23 (2 га).", log)
         End Using
     End Sub
 
@@ -122,6 +130,21 @@ Public Class frmMainTests
             Assert.False(isKolLes)
             Контроль(form, form.btn_Контроль13, "02", "*")
             Assert.True(isKolLes)
+        End Using
+    End Sub
+
+    ' Each check ends only the Notepad that the window opened, not another one that runs.
+    <Fact>
+    Public Sub Controls_leave_other_notepads_running()
+        Using form = Открыть("")
+            Dim other = IO.Path.Combine(IO.Path.GetDirectoryName(fileErrors), "notepad")
+            IO.File.Copy("/bin/sleep", other)
+            IO.File.WriteAllText(fileErrors, "")
+            For Each button In {form.btn_Контроль12, form.btn_Контроль13}
+                Dim running = Process.Start(other, "2")
+                Контроль(form, button, "01", "*")
+                Assert.Equal(0, running.ExitCode)
+            Next
         End Using
     End Sub
 
