@@ -23,15 +23,11 @@ Public Class frmMainTests
         Return form
     End Function
 
-    ' Chooses the region and the unit, clicks the button and returns the log it wrote, once the
-    ' Notepad stand-in that printed it has ended, as a user closes Notepad.
+    ' Chooses the region and the unit, clicks the button and returns the log it wrote.
     Private Shared Function Контроль(form As frmMain, button As Button, region As String, unit As String) As String
         form.cmbox_СубъектРФ.SelectedValue = region
         form.cmbox_Лесничество.SelectedValue = unit
         button.PerformClick()
-        For Each notepad In Process.GetProcessesByName("notepad")
-            notepad.WaitForExit()
-        Next
         Return IO.File.ReadAllText(fileErrors)
     End Function
 
@@ -143,6 +139,7 @@ Public Class frmMainTests
             For Each button In {form.btn_Контроль12, form.btn_Контроль13}
                 Dim running = Process.Start(other, "2")
                 Контроль(form, button, "01", "*")
+                running.WaitForExit()
                 Assert.Equal(0, running.ExitCode)
             Next
         End Using
