@@ -62,16 +62,16 @@ Partial Class frmMain
             If cmbox_Лесничество.SelectedValue.ToString = "*" Then
 
                 ' The RIGHT JOIN keeps every district listed for the region, and Is Null on the
-                ' data side leaves only districts with no row in Данные_13ГЛР. So count2 is the
+                ' data side leaves only districts with no row in Данные_13ГЛР. So sqlCount is the
                 ' number of districts without data.
                 ready = "SELECT Count(Словарь_Лесничеств.КодЛесничества) AS [Count-КодЛесничества] " & _
                                     "FROM Данные_13ГЛР RIGHT JOIN Словарь_Лесничеств ON (Данные_13ГЛР.КодЛесничества = Словарь_Лесничеств.КодЛесничества) AND (Данные_13ГЛР.КодСубъектаРФ = Словарь_Лесничеств.КодСубъектаРФ) " & _
                                     "WHERE (((Словарь_Лесничеств.КодСубъектаРФ)=?) AND ((Данные_13ГЛР.КодЛесничества) Is Null));"
                 comm = New OleDb.OleDbCommand(ready, conn)
                 comm.Parameters.AddWithValue("@КодСубъектаРФ", cmbox_СубъектРФ.SelectedValue.ToString)
-                Dim count2 As Integer = CInt(comm.ExecuteScalar)
+                Dim sqlCount As Integer = CInt(comm.ExecuteScalar)
                 ' With no missing districts nothing is written here, and lesn_sName2 stays "".
-                If count2 > 0 Then
+                If sqlCount > 0 Then
                     ' One region code is filtered and the rows are grouped by region name, so this
                     ' reader returns at most one row.
                     ready = "SELECT Словарь_СубъектовРФ.НаименованиеСубъектаРФ, Count(Словарь_Лесничеств.КодЛесничества) AS [Count-КодЛесничества] " & _
@@ -101,7 +101,7 @@ Partial Class frmMain
 
                         ' The loaded count is the total minus the missing ones. With 12 districts
                         ' and 3 missing, this writes "Загружено 9 из 12 лесничеств."
-                        WriterTXT(fileErrors, String.Format(lesn_sName1, reader(1) - count2, reader(1).ToString), True)
+                        WriterTXT(fileErrors, String.Format(lesn_sName1, reader(1) - sqlCount, reader(1).ToString), True)
 
                         ' Marks the district count as the latest finding. The check before
                         ' isKolLes treats this value differently from all others.
@@ -113,7 +113,7 @@ Partial Class frmMain
                 End If
             End If
 
-            Dim naimal = "Не загружены данные PPP_lesfond."
+            Dim lesfond_sName = "Не загружены данные PPP_lesfond."
             If cmbox_Лесничество.SelectedValue.ToString = "*" Then
                 ' Rows whose КодЛесКультуры is one of the eight listed codes are ignored. If the
                 ' region has no other rows, the "не загружены" finding is written.
@@ -126,29 +126,29 @@ Partial Class frmMain
 
                 ' Only zero versus non-zero matters, so the rows are counted by reading through
                 ' them.
-                Dim numberOKVED As Integer = 0
+                Dim numberLesfond As Integer = 0
                 While reader.Read
-                    numberOKVED += 1
+                    numberLesfond += 1
                 End While
                 reader.Close()
 
-                If numberOKVED = 0 Then
+                If numberLesfond = 0 Then
                     If Not isDirty Then WriterTXT(fileErrors, Now.ToString("yyyy.MM.dd HH:mm:ss"), True)
                     ' The region name is taken from the in-memory ds table, not from the database.
                     ' If no row matches, the list is empty and T_Query(0) throws
                     ' ArgumentOutOfRangeException.
                     Dim T_Query = (From r_ In ds.Tables("Словарь_СубъектовРФ") Where r_.Field(Of String)("КодСубъектаРФ") = cmbox_СубъектРФ.SelectedValue.ToString Select r_.Field(Of String)("НаименованиеСубъектаРФ")).ToList
-                    Dim mes As String = T_Query(0)
+                    Dim nameSub As String = T_Query(0)
 
-                    If lesn <> mes Then
-                        lesn = mes
+                    If lesn <> nameSub Then
+                        lesn = nameSub
                         WriterTXT(fileErrors, "", True)
-                        WriterTXT(fileErrors, mes.ToString.ToUpper, True)
+                        WriterTXT(fileErrors, nameSub.ToString.ToUpper, True)
                     End If
 
-                    WriterTXT(fileErrors, naimal, True)
+                    WriterTXT(fileErrors, lesfond_sName, True)
 
-                    lesn_sName2 = naimal
+                    lesn_sName2 = lesfond_sName
                     isDirty = True
 
                 End If
