@@ -76,7 +76,6 @@ Partial Public Class frmMain
             {"200", "201"},
             {"300", "301"}
         }
-            cmd12 = New OleDbCommand
 
             If IO.File.Exists(fileErrors) Then
                 Dim ps() As Process = Process.GetProcessesByName("notepad")

@@ -36,7 +36,7 @@ Partial Class frmMain
             Dim lesn As String = ""
             codeSub = ""
             Dim ready As String
-            Dim comm As New OleDb.OleDbCommand
+            Dim comm As OleDb.OleDbCommand
 
             ' Runs only when the log file already exists. Only the notepad that this window opened
             ' on the log is ended; other notepads keep running.
@@ -143,7 +143,7 @@ Partial Class frmMain
                     If lesn <> nameSub Then
                         lesn = nameSub
                         WriterTXT(fileErrors, "", True)
-                        WriterTXT(fileErrors, nameSub.ToString.ToUpper, True)
+                        WriterTXT(fileErrors, nameSub.ToUpper, True)
                     End If
 
                     WriterTXT(fileErrors, lesfond_sName, True)

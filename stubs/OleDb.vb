@@ -30,9 +30,6 @@ Namespace Global.System.Data.OleDb
         Friend ReadOnly Sqlite As New Global.Mono.Data.Sqlite.SqliteCommand
         Public ReadOnly Parameters As New OleDbParameterCollection(Sqlite)
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(sql As String, connection As OleDbConnection)
             Sqlite.CommandText = sql
             Sqlite.Connection = connection.Sqlite
